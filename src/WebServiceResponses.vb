@@ -44,12 +44,12 @@ Public NotInheritable Class JsonSerializer(Of T As Class)
 
         Using memoryStream = New System.IO.MemoryStream()
             serializer.WriteObject(memoryStream, instance)
-            Return System.Text.Encoding.Default.GetString(memoryStream.ToArray)
+            Return System.Text.Encoding.UTF8.GetString(memoryStream.ToArray)
         End Using
     End Function
 
     Public Shared Function DeSerialize(ByVal json As String) As T
-        Using memoryStream = New IO.MemoryStream(System.Text.Encoding.Default.GetBytes(json))
+        Using memoryStream = New IO.MemoryStream(System.Text.Encoding.UTF8.GetBytes(json))
             Dim serializer = New System.Runtime.Serialization.Json.DataContractJsonSerializer(GetType(T))
             ' TryCast yields Nothing when the JSON does not produce a T. This is why T is
             ' constrained to Class.
