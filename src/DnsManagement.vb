@@ -19,10 +19,8 @@ Public Class DnsManagement
     ''' </summary>
     Sub New()
         Dim intLoopIndex As Integer
-        Dim MyCMSSite As SiteProperties
 
         For intLoopIndex = 0 To CMSSites.GetUpperBound(0)
-            CMSSites(intLoopIndex) = MyCMSSite
             CMSSites(intLoopIndex).HostName = ""
             CMSSites(intLoopIndex).DottedAddress = ""
         Next
